@@ -41,12 +41,10 @@ Public Class XML
     Public Property UseASIIOnSave As Boolean
     Public Property SaveWithoutUTF8Header As Boolean
     Public Property Last_Error As String = ""
-    Private ReadOnly Profile As iXML.ZUGFeRDProfile
     Private ReadOnly TestIndicator As Boolean
 
     Public Sub New(Profile As iXML.ZUGFeRDProfile, TestIndicator As Boolean, LicenseKey As String, Version As iXML.ZUGFeRDVersion)
         Me.New(LicenseKey, Version)
-        Me.Profile = Profile
         Me.TestIndicator = TestIndicator
     End Sub
 
@@ -75,7 +73,7 @@ Public Class XML
     Public Sub CreateInvoice(ID As String, Note As String, IssueDate As String, DateFormat As String, Name As String, NoteSubjectCode As String, Currency As String)
         Invoice = NewInvoice()
         Put(Context & "TestIndicator/udt:Indicator", TestIndicator.ToString.ToLower)
-        ' EN 16931 for the Comfort profile; XRechnung, the KOSIT standard, builds on it.
+        ' EN 16931 for the Comfort profile, the only one here; XRechnung, the KOSIT standard, builds on it.
         Put(Context & "GuidelineSpecifiedDocumentContextParameter/ID", "urn:cen.eu:en16931:2017" & If(isKOSIT, "#compliant#urn:xeinkauf.de:kosit:xrechnung_3.0", ""))
         Put("ExchangedDocument/ID", ID)
         Put("ExchangedDocument/Name", Name)
@@ -449,23 +447,25 @@ Public Class XML
     Public Function SaveXML(Path As String, LicenseKey As String, Version As iXML.ZUGFeRDVersion) As Boolean
         Dim settings As New XmlWriterSettings With {.Indent = True,
             .Encoding = If(UseASIIOnSave, Encoding.ASCII, New UTF8Encoding(Not SaveWithoutUTF8Header))}
-        Try
-            Using w = XmlWriter.Create(Path, settings)
-                Invoice.Save(w)
-            End Using
-            Last_Error = ""
-            Return True
-        Catch ex As Exception
-            Last_Error = ex.Message
-            Return False
-        End Try
+        Return Attempt(Sub()
+                           Using w = XmlWriter.Create(Path, settings)
+                               Invoice.Save(w)
+                           End Using
+                       End Sub)
     End Function
 
     Public Function FillZUGFeRD_Structure(Path As String, LicenseKey As String) As Boolean
+        Return Attempt(Sub()
+                           Dim read = XElement.Load(Path)
+                           If read.Name <> Rsm + "CrossIndustryInvoice" Then Throw New XmlException(Path & " holds no Cross Industry Invoice.")
+                           Invoice = read
+                       End Sub)
+    End Function
+
+    ''' <summary>Runs Work: True, or False with the reason in Last_Error.</summary>
+    Private Function Attempt(Work As Action) As Boolean
         Try
-            Dim read = XElement.Load(Path)
-            If read.Name <> Rsm + "CrossIndustryInvoice" Then Throw New XmlException(Path & " holds no Cross Industry Invoice.")
-            Invoice = read
+            Work()
             Last_Error = ""
             Return True
         Catch ex As Exception

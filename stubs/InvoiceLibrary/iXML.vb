@@ -20,7 +20,7 @@ Namespace iXML
         SEPADirectDebit = 59
     End Enum
 
-    ''' <summary>Duty or tax category codes of UNTDID 5305, in the order of VatCategoryCodes.</summary>
+    ''' <summary>Duty or tax category codes of UNTDID 5305, in the order of XML.VatCategoryCode.</summary>
     Public Enum VAT_Category
         StandardRate
     End Enum
