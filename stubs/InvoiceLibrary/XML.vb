@@ -340,14 +340,20 @@ Public Class XML
         If MoreInformation <> "" Then Node(pm, "Information", True).Value = MoreInformation
         Put("ApplicableTradeSettlementFinancialCard/ID", CardID, , , pm)
         Put("ApplicableTradeSettlementFinancialCard/CardholderName", CardholderName, , , pm)
-        Dim account = If(IsDebtorAccount, "PayerPartyDebtorFinancialAccount/", "PayeePartyCreditorFinancialAccount/")
-        Put(account & "IBANID", IBAN, , , pm)
-        Put(account & "AccountName", AccountName, , , pm)
-        Put(account & "ProprietaryID", ProprietaryID, , , pm)
-        Dim bank = If(IsDebtorAccount, "PayerSpecifiedDebtorFinancialInstitution/", "PayeeSpecifiedCreditorFinancialInstitution/")
-        Put(bank & "BICID", BIC, , , pm)
-        Put(bank & "Name", BankName, , , pm)
+        Put(Account(IsDebtorAccount) & "IBANID", IBAN, , , pm)
+        Put(Account(IsDebtorAccount) & "AccountName", AccountName, , , pm)
+        Put(Account(IsDebtorAccount) & "ProprietaryID", ProprietaryID, , , pm)
+        Put(Bank(IsDebtorAccount) & "BICID", BIC, , , pm)
+        Put(Bank(IsDebtorAccount) & "Name", BankName, , , pm)
     End Sub
+
+    Private Shared Function Account(IsDebtorAccount As Boolean) As String
+        Return If(IsDebtorAccount, "PayerPartyDebtorFinancialAccount/", "PayeePartyCreditorFinancialAccount/")
+    End Function
+
+    Private Shared Function Bank(IsDebtorAccount As Boolean) As String
+        Return If(IsDebtorAccount, "PayerSpecifiedDebtorFinancialInstitution/", "PayeeSpecifiedCreditorFinancialInstitution/")
+    End Function
 
     Public WriteOnly Property CreditorReferenceID As String
         Set
@@ -489,11 +495,11 @@ Public Class XML
 
     ''' <summary>IsDebtorAccount names the account side as in AddPaymentMeans.</summary>
     Public Function InvoicePaymentMeansIBAN(Index As Integer, IsDebtorAccount As Boolean) As String
-        Return Text(PaymentMeansNodes(Index), If(IsDebtorAccount, "PayerPartyDebtorFinancialAccount", "PayeePartyCreditorFinancialAccount") & "/IBANID")
+        Return Text(PaymentMeansNodes(Index), Account(IsDebtorAccount) & "IBANID")
     End Function
 
     Public Function InvoicePaymentMeansBIC(Index As Integer, IsDebtorAccount As Boolean) As String
-        Return Text(PaymentMeansNodes(Index), If(IsDebtorAccount, "PayerSpecifiedDebtorFinancialInstitution", "PayeeSpecifiedCreditorFinancialInstitution") & "/BICID")
+        Return Text(PaymentMeansNodes(Index), Bank(IsDebtorAccount) & "BICID")
     End Function
 
     Public Function DocumentNotesCount() As Integer
