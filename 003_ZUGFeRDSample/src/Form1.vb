@@ -36,7 +36,7 @@ Public Class Form1
         ' All String-to-Double conversions in this handler follow the thread culture. That covers
         ' the string amounts added into VATSumme and the Double results stored back into strings,
         ' so the decimal separator they use depends on this switch.
-        Dim oldCulture As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo("de-DE")
+        Dim oldCulture As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo("en-US")
         Dim attemptCurrent As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = oldCulture
         alo = New Aloaha_ZUGFeRD.XML(ProfileType, TestIndicator, LicenseKey, Aloaha_ZUGFeRD.iXML.ZUGFeRDVersion.ZUG2p1)
@@ -270,7 +270,7 @@ Public Class Form1
                                         "", BasisAmountCurrencyID, Waehrungszeichen, "", "")
 
             '*** Steuer
-            Dim TaxCalculatedAmount As String = VATSumme * TaxRate / 100
+            Dim TaxCalculatedAmount As String = Math.Round(VATSumme * TaxRate / 100, 2)
             Dim TaxBasisAmount As String = VATSumme
             Dim TaxTypeCode As String = "VAT"
             Dim TaxCategoryCode As String = alo.VatCategoryCode(Aloaha_ZUGFeRD.iXML.VAT_Category.StandardRate)
@@ -313,10 +313,7 @@ Public Class Form1
             Dim PdfPath As String = "o:\temp\Rechnung.pdf"
             Dim TemplatePath As String = "o:\temp\template.docx"
             If IO.File.Exists(PdfPath) Then IO.File.Delete(PdfPath)
-            ' This changes the form field, not a local. From here on, Button2 and Button3 load
-            ' their input from this path rather than testing.xml. The document and merge steps
-            ' below also read from it.
-            outxml = "o:\temp\aaa.xml"
+            ' The document and merge steps below read the invoice just saved to outxml.
             alo.CreateDocFromXML(outxml, PdfPath, TemplatePath, LicenseKey, True, "", True)
 
             Dim ZUGFeRDPdf As String = "o:\temp\zugferdrechnung.pdf"
@@ -328,7 +325,7 @@ Public Class Form1
         End If
         alo = Nothing
 
-        ' Restores the culture saved before the switch to de-DE, so other code on the UI thread
+        ' Restores the culture saved before the switch to en-US, so other code on the UI thread
         ' formats and parses numbers as before.
         System.Threading.Thread.CurrentThread.CurrentCulture = attemptCurrent
         Button1.Enabled = True
