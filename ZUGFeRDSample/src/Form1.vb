@@ -36,9 +36,9 @@ Public Class Form1
         ' All String-to-Double conversions in this handler follow the thread culture. That covers
         ' the string amounts added into VATSumme and the Double results stored back into strings,
         ' so the decimal separator they use depends on this switch.
-        Dim oldCulture As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo("en-US")
-        Dim attemptCurrent As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
-        System.Threading.Thread.CurrentThread.CurrentCulture = oldCulture
+        Dim newCulture As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo("en-US")
+        Dim oldCulture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        System.Threading.Thread.CurrentThread.CurrentCulture = newCulture
         alo = New Aloaha_ZUGFeRD.XML(ProfileType, TestIndicator, LicenseKey, Aloaha_ZUGFeRD.iXML.ZUGFeRDVersion.ZUG2p1)
         alo.ZUGfeRDStandard = Aloaha_ZUGFeRD.iXML.ZUGFeRDVersion.ZUG2p1
         alo.EightAfterKommaDigitsfor4 = False
@@ -327,7 +327,7 @@ Public Class Form1
 
         ' Restores the culture saved before the switch to en-US, so other code on the UI thread
         ' formats and parses numbers as before.
-        System.Threading.Thread.CurrentThread.CurrentCulture = attemptCurrent
+        System.Threading.Thread.CurrentThread.CurrentCulture = oldCulture
         Button1.Enabled = True
         Button2.Enabled = True
         Button3.Enabled = True
@@ -343,9 +343,9 @@ Public Class Form1
         Dim docinpath As String = "o:\temp\wordrechnung.docx"
         Dim docoutpath As String = ""
         Dim alo As Aloaha_ZUGFeRD.XML
-        Dim oldCulture As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo("de-DE")
-        Dim attemptCurrent As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
-        System.Threading.Thread.CurrentThread.CurrentCulture = oldCulture
+        Dim newCulture As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo("de-DE")
+        Dim oldCulture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        System.Threading.Thread.CurrentThread.CurrentCulture = newCulture
         alo = New Aloaha_ZUGFeRD.XML(LicenseKey, Aloaha_ZUGFeRD.iXML.ZUGFeRDVersion.ZUG2p1)
         ' If loading fails, nothing is written, and the buttons are simply re-enabled.
         If alo.FillZUGFeRD_Structure(outxml, LicenseKey) Then
@@ -370,7 +370,7 @@ Public Class Form1
 
 
         alo = Nothing
-        System.Threading.Thread.CurrentThread.CurrentCulture = attemptCurrent
+        System.Threading.Thread.CurrentThread.CurrentCulture = oldCulture
         Button1.Enabled = True
         Button2.Enabled = True
     End Sub
