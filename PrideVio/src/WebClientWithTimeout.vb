@@ -1,5 +1,4 @@
 Option Strict On
-Imports System.Runtime.CompilerServices
 Imports System.Net
 Public Class WebClientWithTimeout
     Inherits WebClient
