@@ -151,7 +151,7 @@ Public Class Form1
 
             ' Only one AddTradeTax block is written, using this rate. Every position passes the
             ' literal "19.00" as its rate, and the two must stay equal.
-            Dim TaxRate As Double = "19" '19% für jede Position, es kann nur einen Umsatzsteuersatz geben
+            Dim TaxRate As Double = 19 '19% für jede Position, es kann nur einen Umsatzsteuersatz geben
             ' This overrides the field value, so the direct-debit branch below is the one taken.
             IstBankEinzug = True
             If Not IstBankEinzug Then
