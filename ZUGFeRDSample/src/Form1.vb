@@ -204,19 +204,19 @@ Public Class Form1
             Dim AllowanceActualAmount As String = ""
             Dim BilledQuantity As String = "5.00"
             Dim BasisAmount As String = "1.00"
-            Dim BasisAmountCurrencyID As String = "50.00"
+            Dim LineNetAmount As String = "50.00"
 
             ' Each position adds its net amount here. VATSumme becomes the tax basis, the line
             ' total and the grand total, so a position added without this line makes the totals
             ' disagree with the lines.
-            VATSumme = VATSumme + BasisAmountCurrencyID
+            VATSumme = VATSumme + LineNetAmount
 
             PositionsNummer = alo.AddProduct_Comfort(PositionsNummer, NotesRabatt, ProductID, PreisProEinheit, _
                                         Einheit, ProductDescription, ProductName, LineTotalAmount, Waehrungszeichen, _
                                         "", Einheit, False, _
                                         "", "", "", _
                                         BilledQuantity, Waehrungszeichen, BasisAmount, Einheit, "VAT", "S", "19.00", _
-                                        "", BasisAmountCurrencyID, Waehrungszeichen, "", "")
+                                        "", LineNetAmount, Waehrungszeichen, "", "")
 
             PositionsNummer = 1
             ProductID = "TB100A3"
@@ -224,9 +224,9 @@ Public Class Form1
             PreisProEinheit = "2.00"
             BilledQuantity = "6.00"
             BasisAmount = "1.00"
-            BasisAmountCurrencyID = "12.00"
+            LineNetAmount = "12.00"
 
-            VATSumme = VATSumme + BasisAmountCurrencyID
+            VATSumme = VATSumme + LineNetAmount
 
 
             PositionsNummer = alo.AddProduct_Comfort(PositionsNummer, NotesRabatt, ProductID, PreisProEinheit, _
@@ -234,7 +234,7 @@ Public Class Form1
                                         "", Einheit, False, _
                                         "", "", "", _
                                         BilledQuantity, Waehrungszeichen, BasisAmount, Einheit, "VAT", "S", "19.00", _
-                                        "", BasisAmountCurrencyID, Waehrungszeichen, "", "")
+                                        "", LineNetAmount, Waehrungszeichen, "", "")
 
             '**Zweite Position **Beispiel Rabatt
             NotesRabatt = "Rabatt gegeben" 'auch wenn zb 0.00 oder 10% gegeben
@@ -258,16 +258,16 @@ Public Class Form1
             ' than an exception, and that value flows into the quantity and amount.
             BilledQuantity = Math.Round(Stückpreis * BasisAmount, 4)
             ' Rounded to 2 places, the precision of a currency amount. The quantity above keeps 4.
-            BasisAmountCurrencyID = Math.Round(Stückpreis * PreisProEinheit, 2)
+            LineNetAmount = Math.Round(Stückpreis * PreisProEinheit, 2)
 
-            VATSumme = VATSumme + BasisAmountCurrencyID
+            VATSumme = VATSumme + LineNetAmount
 
             PositionsNummer = alo.AddProduct_Comfort(PositionsNummer, NotesRabatt, ProductID, PreisProEinheit, _
                                         Einheit, ProductDescription, ProductName, LineTotalAmount, Waehrungszeichen, _
                                         "", Einheit, False, _
                                         AllowanceActualAmount, Waehrungszeichen, "", _
                                         BilledQuantity, Waehrungszeichen, BasisAmount, Einheit, "VAT", "S", "19.00", _
-                                        "", BasisAmountCurrencyID, Waehrungszeichen, "", "")
+                                        "", LineNetAmount, Waehrungszeichen, "", "")
 
             '*** Steuer
             Dim TaxCalculatedAmount As String = Math.Round(VATSumme * TaxRate / 100, 2)
